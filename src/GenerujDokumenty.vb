@@ -313,11 +313,12 @@ Module GenerujDokumenty
 
                     Form_Status_Dodaj_Opis_Debug("Zapisuję dokument do bazy...", False, "", False)
                     Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.Zapisz_do_Optimy_24x24, "Zapisuję dokument do bazy...", False, False)
+                    Faktura.SplitPay = IIf(_Zapisywac_Jako_MPP, 1, 0)
                     Faktura.Bufor = IIf(CzyZapisacDoBufora, 1, 0)
                     'jeżeli import poprawny to zapis sesji
                     Zapis_Sesji()
                     Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.ZAPISZ_OK, "Zapisano dokument: " & Faktura.NumerPelny, False, False)
-                    Form_Status_Dodaj_Opis("#NZapisano dokument " & Faktura.NumerPelny, False, "", False, False)
+                    Form_Status_Dodaj_Opis("#NZapisano dokument: " & Faktura.NumerPelny, False, "", False, False)
                 End If
 
                 Form_Status_Dodaj_Opis("#ZKoniec importu.", False, "", False, False)
