@@ -21,6 +21,12 @@ Public Module JK_Struktury
         NP = 4
     End Enum
 
+    ''' <summary>Adds Element to Lista, making the list on the first add.</summary>
+    Private Sub Dodaj_Do_Listy(Of T)(ByRef Lista As List(Of T), Element As T)
+        If Lista Is Nothing Then Lista = New List(Of T)
+        Lista.Add(Element)
+    End Sub
+
     Public Structure Atrybuty_Class
         Public Enum Atrybut_Typ
             Dok_Fiskalny
@@ -35,8 +41,7 @@ Public Module JK_Struktury
         Public Lista As List(Of Atrybut)
 
         Public Sub DodajAtrybut(Nowy As Atrybut)
-            If Lista Is Nothing Then Lista = New List(Of Atrybut)
-            Lista.Add(Nowy)
+            Dodaj_Do_Listy(Lista, Nowy)
         End Sub
     End Structure
 
@@ -78,8 +83,7 @@ Public Module JK_Struktury
         Public Pozycje As List(Of Pozycja_HA)
 
         Public Sub DodajPozycje(Pozycja As Pozycja_HA)
-            If Pozycje Is Nothing Then Pozycje = New List(Of Pozycja_HA)
-            Pozycje.Add(Pozycja)
+            Dodaj_Do_Listy(Pozycje, Pozycja)
         End Sub
 
         Public Sub Atrybuty_AddNew(Nowy As Atrybuty_Class.Atrybut)
@@ -91,8 +95,7 @@ Public Module JK_Struktury
         Public Dokumenty_HA As List(Of Dokument_HA_Class)
 
         Public Sub AddNew(Dokument As Dokument_HA_Class)
-            If Dokumenty_HA Is Nothing Then Dokumenty_HA = New List(Of Dokument_HA_Class)
-            Dokumenty_HA.Add(Dokument)
+            Dodaj_Do_Listy(Dokumenty_HA, Dokument)
         End Sub
     End Structure
 
