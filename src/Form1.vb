@@ -64,7 +64,9 @@ Public Class Form1
             Module_JK_Funkcje.JK_Powiedz(False)
             Me.GroupBox3.Enabled = True
         Catch ex As Exception
-
+            Module_JK_Funkcje.JK_Powiedz(False)
+            Me.GroupBox3.Enabled = True
+            _Bledy_Obsluga_Komunikatow_Catch("#CBłąd!", ex)
         End Try
 
         ' The import button is disabled after every run, so a file must be loaded again before the
@@ -124,9 +126,8 @@ Public Class Form1
             Dim _Dane_XLS As DataTable = JK_Plik_XLS_to_DataTable(Plik, _Arkusz_Importu, _Encoding_Enum.UTF8, True, 0, False, -1, "", "")
 
             Me.TSL_Status_Ustaw_Ikone(My.Resources.Resources.STOPY_16x16, False, False)
-            ' At least two data rows are needed; a sheet with one row is reported as having no
-            ' data.
-            If _Wspolne.Columns.Count > 0 AndAlso _Dane_XLS.Rows.Count > 1 Then
+            ' A sheet without data rows is reported as having no data.
+            If _Wspolne.Columns.Count > 0 AndAlso _Dane_XLS.Rows.Count > 0 Then
                 Me.TSL_Status_Ustaw_Ikone(My.Resources.Resources.STOPY_16x16, False, False)
                 ' Earlier documents are dropped before a new load, and also on every failure, so a
                 ' bad file leaves nothing to import.

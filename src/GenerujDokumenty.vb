@@ -273,7 +273,7 @@ Module GenerujDokumenty
                             'Zakładam walutę dokumentu (o ile inna niż PLN)
                             If Not (IsNothing(Dokument.Waluta)) AndAlso ((Dokument.Waluta.Trim <> "PLN") And (Dokument.Waluta.Trim <> "")) Then
 
-                                Dim Waluta_JK_Temp As Object = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Nieaktualizowana = 0 and WNa_Symbol='" & Replace(Dokument.Waluta, "'", "''") & "'")
+                                Dim Waluta_JK_Temp As Object = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Nieaktualizowana = 0 and WNa_Symbol='" & Replace(Dokument.Waluta.Trim, "'", "''") & "'")
                                 Faktura.Waluta = Waluta_JK_Temp
                             End If
                             Faktura.TypNB = Dokument.Typ_NB
@@ -299,9 +299,8 @@ Module GenerujDokumenty
                         End If
                     Else
 
-                        ' A duplicate also clears the flag, so a document still pending at this
-                        ' point is not saved when the next order number arrives.
-                        CzyDodawacDokument = False
+                        ' A duplicate opens no document and leaves the pending one to be saved
+                        ' when the next order number arrives or after the loop.
                         If Czy_pokazywac_duplikat = True Then
                             Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.Uwaga_24x24, "Pomijam dokument (duplikacja): " & Dokument.NumerPelny, False, False)
                             Form_Status_Dodaj_Opis("#PPomijam dokument (duplikacja): " & Dokument.NumerPelny, False, "", False, False)

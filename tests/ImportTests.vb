@@ -46,6 +46,15 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Sub Nowy_dokument_przed_duplikatem_zostaje_zapisany()
+        Tabela("INSERT INTO cdn.TraNag (TrN_NumerObcy) VALUES ('D/2')")
+        Dim Log = Importuj("dane.xlsx")
+        Assert.Contains("Pomijam dokument (duplikacja): D/2", Log)
+        Assert.Contains("Zapisano dokument: FA/1/2026", Log)
+        Assert.Equal("K1", Dokument("D/1")("pod"))
+    End Sub
+
+    <Fact>
     Sub Nieznany_towar_wstrzymuje_dokument_a_nieznany_kontrahent_to_jednorazowy()
         Dim Log = Importuj("bledy.xlsx")
         Assert.Contains(Log, Function(l) l.StartsWith("Błąd pozycji TX: "))

@@ -46,10 +46,9 @@ Public Class WczytywanieTests
     End Sub
 
     <Fact>
-    Sub Jeden_wiersz_albo_brak_arkusza_to_blad_odczytu()
-        Assert.False(Wczytaj("jeden.xlsx"))
-        Assert.Equal("Brak danych w pliku!", Forma.TSL_Status.Text)
-        Assert.Null(GenerujDokumenty._Dokumenty_HA.Dokumenty_HA)
+    Sub Jeden_wiersz_to_dokument_a_brak_arkusza_to_blad_odczytu()
+        Assert.True(Wczytaj("jeden.xlsx"))
+        Assert.Equal("J/1", GenerujDokumenty._Dokumenty_HA.Dokumenty_HA.Single.NumerPelny)
         Ustaw("Nazwa arkusza do importu", "Brak")
         Try
             Form_Status_Kasuj_Poprzedne_Statusy()
