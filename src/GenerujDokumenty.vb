@@ -127,7 +127,7 @@ Module GenerujDokumenty
                 ' Drafts go to the buffer (Bufor = 1) instead of being posted.
                 Dim CzyZapisacDoBufora As Boolean = Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
                 Dim Kod_Kontrahenta_jednorazowego As String = Rejestr_Odczytaj("Kod kontrahenta jednorazowego", False).ToString.Trim
-                Dim CzyWieleArytutow As Boolean = Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
+                Dim CzyWieleAtrybutow As Boolean = Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
                 Dim Symbol_Numeracji As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu FS", False).ToString.Trim.ToUpper
                 Dim Czy_pokazywac_duplikat As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy pokazywać informacje o duplikatach", False).ToString.Trim.ToUpper = "TAK"
 
@@ -273,8 +273,7 @@ Module GenerujDokumenty
                             'Zakładam walutę dokumentu (o ile inna niż PLN)
                             If Not (IsNothing(Dokument.Waluta)) AndAlso ((Dokument.Waluta.Trim <> "PLN") And (Dokument.Waluta.Trim <> "")) Then
 
-                                Dim Waluta_JK_Temp As Object = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Nieaktualizowana = 0 and WNa_Symbol='" & Replace(Dokument.Waluta.Trim, "'", "''") & "'")
-                                Faktura.Waluta = Waluta_JK_Temp
+                                Faktura.Waluta = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Nieaktualizowana = 0 and WNa_Symbol='" & Replace(Dokument.Waluta.Trim, "'", "''") & "'")
                             End If
                             Faktura.TypNB = Dokument.Typ_NB
 
@@ -282,7 +281,7 @@ Module GenerujDokumenty
                             ' ToUpper.
                             Faktura.Uwagi = ("" & Dokument.Opis & "").ToUpper.Trim
 
-                            JK_OPT_Dodaj_Atrybuty_Do_Obiektu_HA(Faktura, JK_OPT_Dodaj_Atrybut_Do_Obiektu_HA_Enum_TypObiektu.Dokument, CzyWieleArytutow, Dokument.Atrybuty, Form1, False)
+                            JK_OPT_Dodaj_Atrybuty_Do_Obiektu_HA(Faktura, JK_OPT_Dodaj_Atrybut_Do_Obiektu_HA_Enum_TypObiektu.Dokument, CzyWieleAtrybutow, Dokument.Atrybuty, Form1, False)
                         End If
 
                         ' The transaction kind is copied to Export only for Proforma; other kinds
@@ -290,13 +289,10 @@ Module GenerujDokumenty
                         If Dokument.RodzajTransakcji = JK_Bibliotekax_4.JK_Struktury.RodzajTransakcji_Enum.Proforma Then Faktura.Export = Dokument.RodzajTransakcji
                         ' Runs for every entry, so consecutive entries with the same number all
                         ' add lines to the one open Faktura.
-                        Dim _Czy_sa_pozycje_poprawie_przygotowane As Boolean = JK_OPT_Dodaj_Pozycje_HA(JK_OPT_Sesja, Faktura, Dokument.Pozycje.ToArray, Form1, False, False)
+                        Dim _Czy_sa_pozycje_poprawnie_przygotowane As Boolean = JK_OPT_Dodaj_Pozycje_HA(JK_OPT_Sesja, Faktura, Dokument.Pozycje.ToArray, Form1, False, False)
                         ' One bad line blocks the whole order, since the flag is reset only when
                         ' the next document is opened.
-                        If Not _Czy_sa_pozycje_poprawie_przygotowane Then CzyDodawacDokument = False
-
-                        If Dokument.Pozycje.Count = Faktura.Elementy.Count Then
-                        End If
+                        If Not _Czy_sa_pozycje_poprawnie_przygotowane Then CzyDodawacDokument = False
                     Else
 
                         ' A duplicate opens no document and leaves the pending one to be saved
