@@ -1,18 +1,18 @@
 ''' <summary>
-''' The documents that the load job reads from the sheet and the import job writes to Optima. The
+''' The documents that the file load reads from the sheet and the import writes to Optima. The
 ''' three structures are value types: Nothing resets one, and each list is made on its first add,
 ''' so every document keeps its own lines and attributes.
 ''' </summary>
 Public Module JK_Struktury
 
     Public Enum RodzajTransakcji_Enum
-        odwrsc = 1
+        Odwrocony = 1
         Proforma = 2
     End Enum
 
     Public Enum Dokument_Typ_NB_Enum
         Netto = 1
-        Brutt = 2
+        Brutto = 2
     End Enum
 
     Public Enum StawkaVAT_Flaga_Enum

@@ -75,8 +75,6 @@ Public Class Form1
     End Sub
 
     Private Function Wczytaj_plik_XLS_Evbeto() As Boolean
-        Dim plik As String = ""
-        Dim encode As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
         Me.OpenFileDialog1.Filter = "Plik XLS|*.xls|Plik XLSX|*.xlsx"
         ' "*.xls" works as a marker: if the dialog is cancelled, the name stays unchanged and the
         ' load stops with the "no file" status.
@@ -152,7 +150,7 @@ Public Class Form1
                         _Dokument_HA.Data_Wystawienia = _Dokument_HA.Data_Dokumentu
                         _Dokument_HA.Waluta = ""
                         ' Only "TAK", in any case, sets MPP; anything else leaves it off.
-                        _Dokument_HA.MPP = IIf((_WIERSZ("MPP") & "").ToString.Trim.ToUpper = "TAK", True, False)
+                        _Dokument_HA.MPP = (_WIERSZ("MPP") & "").ToString.Trim.ToUpper = "TAK"
                         ' An empty due date is not parsed, so Termin keeps its reset value.
                         If (_WIERSZ("termin płatności") & "").ToString.Trim <> "" Then
                             _Dokument_HA.Termin = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(_WIERSZ("termin płatności"), "")
@@ -171,7 +169,7 @@ Public Class Form1
                         ' "odwrócony" also gets a zero rate with the NP flag in the rate selection
                         ' below.
                         If (_WIERSZ("stawka VAT") & "").ToString.ToUpper = "odwrócony".ToUpper Then
-                            _Dokument_HA.RodzajTransakcji = JK_Bibliotekax_4.JK_Struktury.RodzajTransakcji_Enum.odwrsc
+                            _Dokument_HA.RodzajTransakcji = JK_Bibliotekax_4.JK_Struktury.RodzajTransakcji_Enum.Odwrocony
                         End If
                         ' A blank or "0" receiver code makes the payer the receiver as well.
                         If (_WIERSZ("Kod Odbiorcy") & "").ToString.Trim <> "" And
@@ -190,9 +188,9 @@ Public Class Form1
                         _Pozycja_HA.Opis = (_WIERSZ("opis") & "").ToString.Trim
                         ' Only "NETTO" gives a net document; any other value, including empty,
                         ' gives gross.
-                        _Dokument_HA.Typ_NB = IIf((_WIERSZ("Faktura liczona od") & "").ToString.Trim.ToString.Trim.ToUpper = "NETTO",
+                        _Dokument_HA.Typ_NB = IIf((_WIERSZ("Faktura liczona od") & "").ToString.Trim.ToUpper = "NETTO",
                                                   JK_Bibliotekax_4.JK_Struktury.Dokument_Typ_NB_Enum.Netto,
-                                                  JK_Bibliotekax_4.JK_Struktury.Dokument_Typ_NB_Enum.Brutt)
+                                                  JK_Bibliotekax_4.JK_Struktury.Dokument_Typ_NB_Enum.Brutto)
                         ' Waluta is set empty above, so the price goes to CenaT; CenaWWD is used
                         ' only once a currency is filled in.
                         If _Dokument_HA.Waluta = "" OrElse _Dokument_HA.Waluta.Trim.ToUpper = "PLN" Then

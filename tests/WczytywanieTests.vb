@@ -21,11 +21,11 @@ Public Class WczytywanieTests
             Assert.False(.MPP)
             Assert.Equal(Date.MinValue, .Termin)
             Assert.Equal("K2", .Odbiorca.Kod)
-            Assert.Equal(Dokument_Typ_NB_Enum.Brutt, .Typ_NB)
+            Assert.Equal(Dokument_Typ_NB_Enum.Brutto, .Typ_NB)
             Assert.Null(.Atrybuty.Lista)
             Assert.Equal(StawkaVAT_Flaga_Enum.ZW, .Pozycje(0).StawkaVAT_FLAGA)
         End With
-        Assert.Equal(RodzajTransakcji_Enum.odwrsc, D(2).RodzajTransakcji)
+        Assert.Equal(RodzajTransakcji_Enum.Odwrocony, D(2).RodzajTransakcji)
         Assert.Equal({"K1", "K1"}, {D(2).Odbiorca.Kod, D(3).Odbiorca.Kod})
         Assert.Equal({StawkaVAT_Flaga_Enum.NP, StawkaVAT_Flaga_Enum.NP}, {D(2).Pozycje(0).StawkaVAT_FLAGA, D(3).Pozycje(0).StawkaVAT_FLAGA})
         Assert.Equal({0.0, 50.5, 8.5}, {D(2).Pozycje(0).StawkaVAT, D(2).Pozycje(0).CenaT, D(3).Pozycje(0).CenaT})
