@@ -1,5 +1,5 @@
 ''' <summary>
-''' The status log: a window that lists the lines of the load and import jobs in order. The prefix
+''' The status log: a window that lists the lines of the file load and the import in order. The prefix
 ''' #Z #C #N #P or #S gives a line its colour (green, red, blue, orange, grey) and is not shown.
 ''' The flags that the callers pass after the text are not used.
 ''' </summary>

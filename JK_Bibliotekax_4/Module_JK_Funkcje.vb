@@ -28,7 +28,7 @@ Public Module JK_Wait_Module
     End Sub
 End Module
 
-''' <summary>A progress indicator; Form1 keeps one, and no job calls its members.</summary>
+''' <summary>A progress indicator; Form1 keeps one, and nothing calls its members.</summary>
 Public Class JK_Progress
 End Class
 
@@ -45,7 +45,7 @@ Public Module Module_JK_Funkcje
         If _Bledy_Do_Komunikatu Then MessageBox.Show(Rozdziel_Prefiks(Opis, Nothing) & vbNewLine & Blad.Message, Application.ProductName, MessageBoxButtons.OK, CType(Ikona, MessageBoxIcon))
     End Sub
 
-    ''' <summary>Turns the busy state (the wait cursor) on or off around a long job.</summary>
+    ''' <summary>Turns the busy state (the wait cursor) on or off around a long task.</summary>
     Public Sub JK_Powiedz(Wlacz As Boolean)
         If Not Wlacz Then JK_Wait_Ukryj() : Return
         Application.UseWaitCursor = True
